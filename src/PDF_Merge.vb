@@ -117,6 +117,15 @@ Public Class PDF_Merge
         End If
         Me.Clear()
     End Sub
+    ''' <summary>
+    ''' Converts an HTML or text file to a temporary PDF and returns its path.
+    ''' </summary>
+    Private Function docconvert(filename As String) As String
+        Dim TempFileName As String = tfc.AddExtension("PDF", False)
+        Dim converter As New PDF_Converter(DiagMode)
+        converter.Convert(filename, TempFileName)
+        Return TempFileName
+    End Function
     Private Function modpages(Duplexopt As System.Drawing.Printing.Duplex, Threehole As Boolean, Text As String) As modpagereturn
         Return modpages(Duplexopt, Threehole, Text, True)
     End Function

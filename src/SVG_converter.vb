@@ -125,7 +125,7 @@ Public Class SVG_converter
     Private Function InchestoTwips(inches As Double) As Int64
         Return inches * 1440
     End Function
-    Protected Sub ThrowException(exceptiontype As String, exception_Message As String, FileName As String)
+    Protected Overloads Sub ThrowException(exceptiontype As String, exception_Message As String, FileName As String)
         ThrowException(exceptiontype, exception_Message, FileName, "")
     End Sub
     ''' <summary>
