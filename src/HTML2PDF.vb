@@ -120,6 +120,7 @@ Public Class HTML2PDF
         Outputfile = FileOut
         LoadHTML(FileIn)
         Save(FileOut)
+        Clear()
         Return success
     End Function
     ''' <summary>

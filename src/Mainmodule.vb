@@ -43,13 +43,13 @@ Module Mainmodule
         AllocConsole()
         Dim currentDomain As AppDomain = AppDomain.CurrentDomain
         AddHandler currentDomain.UnhandledException, AddressOf MyExceptionHandler
-        Message.diagnosticsmode = diagnosticsmode
         ' Holding Ctrl+Alt at start forces logging and diagnostics. This must come before the
         ' converters below are built, since they take diagnosticsmode.
         If My.Computer.Keyboard.CtrlKeyDown And My.Computer.Keyboard.AltKeyDown Then
             Forcelog = True
             diagnosticsmode = True
         End If
+        Message.diagnosticsmode = diagnosticsmode
 
         If Forcelog Then
             Message.Log = True
@@ -284,6 +284,7 @@ End Sub
         If Environment.GetCommandLineArgs().Length = 1 Then
             Printopt = True
             ListFile = AppDomain.CurrentDomain.BaseDirectory() & "ListFile.LST"
+            CurrentPrintersettings.ToPage = CurrentPrintersettings.MaximumPage
             If File.Exists(ListFile) Then
                 Scaningfile = True
             Else
@@ -389,6 +390,7 @@ End Sub
             Case "W"
                 Waitatend = True
                 diagnosticsmode = True
+                Message.diagnosticsmode = True
                 hassetting = True
             ' V converts SVG pages from the XML list instead of printing files.
             Case "V"

@@ -23,9 +23,7 @@ Public Class PDF_Converter
 				Case File_Typer.DocType.Text
 					TextConverter.convert(Filename, OutputFile)
 				Case File_Typer.DocType.PDF
-					' File.Copy without overwrite throws an IOException if OutputFile already
-					' exists.
-					System.IO.File.Copy(Filename, OutputFile) 'since the doc is already pdf then just copy it over.
+					System.IO.File.Copy(Filename, OutputFile, True) 'since the doc is already pdf then just copy it over.
 				Case File_Typer.DocType.HTML
 					HTMLConverter.convert(Filename, OutputFile)
 				' SVG also lands here; the modal box blocks until dismissed and no output is

@@ -378,7 +378,7 @@ Public Class PDF_Merge
         Dim rotation As Int64 = 0
 
         Me.PageNumber = pagenum
-        Dim temp As String = Me.GetRotate(Me, Me.Page)
+        Dim temp As String = Me.GetRotate(Me, pagenum)
         If temp = "" Then
             rotation = 0
         Else
@@ -392,7 +392,7 @@ Public Class PDF_Merge
     End Function
 
     Private Function GetRotate(ByRef docrot As Doc, pagenum As Integer) As String
-        Dim rotate As String = GetInheritedValue(docrot, Page, "/Rotate*:Num")
+        Dim rotate As String = GetInheritedValue(docrot, pagenum, "/Rotate*:Num")
         Me.PageNumber = pagenum
         Return rotate
     End Function

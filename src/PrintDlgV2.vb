@@ -89,6 +89,7 @@ Public Class PrintDlgV2
     End Sub
 
     Private Sub OK_Button_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles OK_Button.Click
+        Cursettings.Duplex = CalcDuplex()
         Me.DialogResult = Windows.Forms.DialogResult.OK
         Me.Close()
     End Sub

@@ -23,6 +23,7 @@ Public Class Text2PDF
         Outputfile = FileOut
         loadText(FileIn)
         Save(FileOut)
+        Clear()
         Return success
     End Function
     Private Sub loadText(ByVal FIlename As String)
