@@ -228,6 +228,8 @@ Public Class PDF_Merge
                     Me.MediaBox.Left = Me.MediaBox.Left - holearea
                 Case offset.Right
                     Me.MediaBox.Width = Me.MediaBox.Width + holearea
+                Case offset.Top
+                    Me.MediaBox.Height = Me.MediaBox.Height + holearea
             End Select
         End If
 

@@ -313,7 +313,8 @@ Namespace WebSupergoo.ABCpdf8
         End Function
 
         ''' <summary>
-        ''' Places as many lines as fit in Rect, wrapping long ones, and removes them from the list.
+        ''' Places as many lines as fit in Rect, wrapping long ones, and removes them from the list. A line
+        ''' needs FontSize of height, and each further line FontSize * 1.2.
         ''' </summary>
         Private Sub PlaceLines(lines As List(Of String), vertical As Double)
             Dim font As New PD.XFont("Arial", FontSize, If(TextStyle.Bold, PD.XFontStyleEx.Bold, PD.XFontStyleEx.Regular))
@@ -321,7 +322,7 @@ Namespace WebSupergoo.ABCpdf8
             Using gfx As PD.XGraphics = PageGraphics()
                 Dim placed As New List(Of String)
                 Dim width As Double = Rect.R - Rect.L
-                While lines.Count > 0 AndAlso (placed.Count + 1) * lineHeight <= Rect.T - Rect.B + 0.01
+                While lines.Count > 0 AndAlso placed.Count * lineHeight + FontSize <= Rect.T - Rect.B + 0.01
                     Dim line As String = lines(0).Replace(vbTab, "    ")
                     Dim fit As Integer = line.Length
                     While fit > 1 AndAlso gfx.MeasureString(line.Substring(0, fit), font).Width > width
@@ -331,7 +332,7 @@ Namespace WebSupergoo.ABCpdf8
                     placed.Add(line.Substring(0, fit))
                     If fit < line.Length Then lines(0) = line.Substring(fit).TrimStart() Else lines.RemoveAt(0)
                 End While
-                Dim top As Double = Rect.T - (Rect.T - Rect.B - placed.Count * lineHeight) * vertical
+                Dim top As Double = Rect.T - (Rect.T - Rect.B - (placed.Count - 1) * lineHeight - FontSize) * vertical
                 Dim brush As New PD.XSolidBrush(Color.Value)
                 For i As Integer = 0 To placed.Count - 1
                     Dim x As Double = Rect.L + (width - gfx.MeasureString(placed(i), font).Width) * HPos
