@@ -35,7 +35,7 @@ Public Class BlankDoc
 
         Dim pc As Long = Me.PageCount
 
-        For i As Long = 1 To pc
+        For i As Long = pc To 1 Step -1
             ' is this the page we added?
             Me.PageNumber = CInt(i)
             ' Every page whose ID differs from the one AddPage returned is deleted.

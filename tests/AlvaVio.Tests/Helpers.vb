@@ -67,6 +67,10 @@ Public Module Helpers
         Return CInt(Text.RegularExpressions.Regex.Match(PdfInfo(file), "Pages:\s+(\d+)").Groups(1).Value)
     End Function
 
+    Public Function Rotation(file As String, page As Integer) As Integer
+        Return CInt(Text.RegularExpressions.Regex.Match(PdfInfo(file, page), "rot:\s+(\d+)").Groups(1).Value)
+    End Function
+
     ''' <summary>
     ''' "left bottom right top" of a page's MediaBox, as pdfinfo shows it.
     ''' </summary>
