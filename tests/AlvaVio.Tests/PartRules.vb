@@ -75,7 +75,7 @@ Public Class PartRules
     End Sub
 
     <Fact>
-    Public Sub Errors_IgnoredFailureIsRecordedAndTheListCloses()
+    Public Sub Errors_IgnoredFailureIsRecordedAndTheListIsPrinted()
         Dim bad As String = Write(NewFolder(), "bad.pdf", "not a pdf")
         Dim errors As ErrorFileList = ErrorFileList.Instance
         errors.clear()
@@ -89,6 +89,10 @@ Public Class PartRules
         Assert.StartsWith(bad & ": ", errors.ToString)
         errors.Close()
         Assert.Matches("End of Log\r?\nError log End: \d{4}/\d\d/\d\d \d\d:\d\d:\d\d\r?\n$", errors.ToString)
+        Dim before() As String = PrintedJobs()
+        Dim listprinter As New PDF_Printer(False)
+        listprinter.PrintString(errors.ToString)
+        Assert.Single(NewJobs(before, 1))
         errors.clear()
     End Sub
 
