@@ -115,7 +115,7 @@ Public Module Helpers
 
     Public ReadOnly Property PrinterOutput As String
         Get
-            Return Path.Combine(Environment.GetEnvironmentVariable("HOME"), "PDF")
+            Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")
         End Get
     End Property
 

@@ -147,6 +147,7 @@ Public Class PartRules
         tfc.Delete()
         Assert.False(File.Exists(dropped))
         Assert.True(File.Exists(kept))
+        File.Delete(kept)
     End Sub
 
     <Fact>
