@@ -133,10 +133,7 @@ Namespace WebSupergoo.ABCpdf8
 
         Public Property PageNumber As Integer
             Get
-                For i As Integer = 0 To pdf.PageCount - 1
-                    If pdf.Pages(i) Is cur Then Return i + 1
-                Next
-                Return 0
+                Return PageNumberOf(cur)
             End Get
             Set(value As Integer)
                 If value < 1 OrElse value > pdf.PageCount Then

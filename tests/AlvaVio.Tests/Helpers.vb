@@ -1,5 +1,3 @@
-Imports System.Diagnostics
-
 ' The singletons (settings, error list, messages) are shared, so the tests run one at a time.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
