@@ -211,7 +211,6 @@ Namespace WebSupergoo.ABCpdf8
             If obj Is Nothing Then Return ""
             Dim key As String = "/" & path.Split(":"c)(0).Replace("*", "").TrimStart("/"c)
             Dim item As PdfItem = obj.Elements(key)
-            If item Is Nothing AndAlso key = "/Parent" AndAlso TypeOf obj Is PdfPage Then item = pdf.Pages
             If item Is Nothing Then Return ""
             If TypeOf item Is PdfReference Then Return CType(item, PdfReference).ObjectNumber.ToString
             If TypeOf item Is PdfObject AndAlso CType(item, PdfObject).IsIndirect Then Return IdOf(CType(item, PdfObject)).ToString
@@ -365,12 +364,16 @@ Namespace WebSupergoo.ABCpdf8
             End Using
         End Sub
 
-        Public Function AddImageBitmap(bitmap As Bitmap, transparent As Boolean) As Integer
+        Private Sub DrawImage(bitmap As Bitmap, left As Double, top As Double, width As Double, height As Double)
             Using stream As New MemoryStream
                 bitmap.Save(stream, Imaging.ImageFormat.Png)
                 stream.Position = 0
-                DrawImage(PD.XImage.FromStream(stream), Rect.L, Rect.T, Rect.R - Rect.L, Rect.T - Rect.B)
+                DrawImage(PD.XImage.FromStream(stream), left, top, width, height)
             End Using
+        End Sub
+
+        Public Function AddImageBitmap(bitmap As Bitmap, transparent As Boolean) As Integer
+            DrawImage(bitmap, Rect.L, Rect.T, Rect.R - Rect.L, Rect.T - Rect.B)
             Return NewId()
         End Function
 
@@ -399,11 +402,7 @@ Namespace WebSupergoo.ABCpdf8
             Dim k As Double = (Rect.R - Rect.L) / browser
             Dim oversample As Integer = 4
             Using bitmap As Bitmap = drawing.Draw(CInt(size.Width * oversample), CInt(size.Height * oversample))
-                Using stream As New MemoryStream
-                    bitmap.Save(stream, Imaging.ImageFormat.Png)
-                    stream.Position = 0
-                    DrawImage(PD.XImage.FromStream(stream), Rect.L, Rect.T, size.Width * k, size.Height * k)
-                End Using
+                DrawImage(bitmap, Rect.L, Rect.T, size.Width * k, size.Height * k)
             End Using
         End Sub
 
