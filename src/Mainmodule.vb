@@ -59,6 +59,14 @@ Module Mainmodule
             Message.postmessage(".Net Version: " & System.Environment.Version.ToString)
             Message.pauseDiag()
         End If
+        Message.postdiagmessage("Get Command line")
+        Dim MergeSuccessful As String = ""
+        ' Settings in Config.inf take priority. The command line is read only when the file is
+        ' missing or sets no option, because ProcessINIFIle returns hassetting. Both are read
+        ' before the converters below are built, since W sets the diagnosticsmode they take.
+        If ProcessINIFIle() = False Then
+            If Processcommandline() = False Then errorexit()
+        End If
         ' The temp collection is shared, so its path is set only on first use.
         If tfc.Iniatalized = False Then tfc.SetPath(tmppath)
         Message.postdiagmessage("Init PDF")
@@ -69,13 +77,6 @@ Module Mainmodule
         Memory.DiagnosticsMode = diagnosticsmode
         Memory.PurgeatRecord = gccollectint
 
-        Message.postdiagmessage("Get Command line")
-        Dim MergeSuccessful As String = ""
-        ' Settings in Config.inf take priority. The command line is read only when the file is
-        ' missing or sets no option, because ProcessINIFIle returns hassetting.
-        If ProcessINIFIle() = False Then
-            If Processcommandline() = False Then errorexit()
-        End If
         If TestFile Then
             If PDFMerger.scannpages(InFile, False) Then
                 Message.waitmsg("Scann good")
@@ -172,12 +173,12 @@ End Sub
                     For Each records As DataRow In dt.Rows
                         InFile = records("Path")
                         Header = records("Header")
-                        ' An OutFile column in the list takes priority. Without it, convert mode
-                        ' derives the name from the input. Otherwise the OutFile from before the
-                        ' loop is kept.
+                        ' An OutFile column in the list takes priority. Without it, a run that does
+                        ' not print derives the name from the input, so no row keeps an earlier
+                        ' row's name. Printing keeps the OutFile from before the loop.
                         If records.Table.Columns.Contains("OutFile") Then
                             OutFile = records("OutFile")
-                        ElseIf Convert Then
+                        ElseIf Not Printopt Then
                             OutFile = InFile + ".PDF"
                         End If
                         ' The count is 1-based and runs across all tables. With FromPage 3 and
@@ -334,14 +335,14 @@ End Sub
         End If
     End Function
     Private Sub Processcommandlinestring(ByVal line As String)
-        line.Replace(Chr(13), "")
-        line.Replace(Chr(10), "")
-        line.Replace(Chr(0), "")
-        line.Replace(Chr(0), "")
+        line = line.Replace(Chr(13), "")
+        line = line.Replace(Chr(10), "")
+        line = line.Replace(Chr(0), "")
+        line = line.Replace(Chr(0), "")
         Dim element As String
         ' The first character picks the option, and its value starts at index 2. For example
-        ' "I:C:\a.pdf" sets InFile to "C:\a.pdf".
-        element = line.Substring(0, 1).ToUpper
+        ' "I:C:\a.pdf" sets InFile to "C:\a.pdf". An empty line picks no option.
+        element = Left(line, 1).ToUpper
         Select Case element
             Case "F"
                 ListFile = line.Substring(2)
@@ -425,20 +426,20 @@ End Sub
         FileName = FileName.Replace(Chr(10), "")
         FileName = FileName.Replace(Chr(9), "")
         If FileName = "" Then
-        ElseIf FileName.Substring(1, 1) = ":" Then
+        ElseIf Mid(FileName, 2, 1) = ":" Then
             Return FileName
-        ElseIf FileName.Substring(0, 2) = "\\" Then
+        ElseIf Left(FileName, 2) = "\\" Then
             Return FileName
-        ElseIf FileName.Substring(0, 5).ToUpper = "FILE:" Then
+        ElseIf Left(FileName, 5).ToUpper = "FILE:" Then
             Return FileName
-        ElseIf FileName.Substring(0, 5).ToUpper = "HTTP:" Then
+        ElseIf Left(FileName, 5).ToUpper = "HTTP:" Then
             Return FileName
         Else
             Dim Dir As String = System.Windows.Forms.Application.StartupPath
             Dim directory As New DirectoryInfo(Dir)
             ' Each leading "..\" climbs one folder from the startup path. With startup C:\App\Bin,
             ' "..\data\x.xml" gives C:\App\data\x.xml.
-            While FileName.Substring(0, 3) = "..\"
+            While Left(FileName, 3) = "..\"
                 FileName = FileName.Substring(3)
                 Dir = directory.Parent.FullName()
                 directory = New DirectoryInfo(Dir)

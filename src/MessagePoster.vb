@@ -76,7 +76,7 @@ Public Class MessagePoster
 	End Sub
 	Public Sub postdiagmessage(ByVal text As String, ByVal val As Double)
 		If diagnosticsmode Then
-			postmessage(text, val)
+			Console.WriteLine(text + "{0:N0}", val)
 		End If
 		' This line is logged only when both Log and LogVerbose are set.
 		LogWriteDiag(text & val.ToString)

@@ -63,7 +63,7 @@ Public Class PDF_Merge
         End Select
         ' Retry reads the file again. Abort ends the whole application. Ignore returns without
         ' appending anything. Once the user agrees to ignore future errors, a failed read only
-        ' posts a message, and processing goes on to the page changes and the append.
+        ' posts a message and returns the same way.
         While True
             Try
                 Read(filename)
@@ -86,18 +86,20 @@ Public Class PDF_Merge
                     End Select
                 Else
                     Message.postmessage("Error Loading " + filename)
+                    Return
                 End If
             End Try
             Exit While
         End While
-        ' A CropBox result means the page test failed before any page was changed. The document is
-        ' redrawn through PDF2PDF into a temporary PDF, read again and processed with the tests
-        ' turned off, so this repair happens at most once per file.
+        ' A CropBox result can come after earlier pages were changed, so the file is read again
+        ' first. It is then redrawn through PDF2PDF into a temporary PDF, read again and processed
+        ' with the tests turned off, so this repair happens at most once per file.
         Select Case modpages(CurrentPrintersettings.Duplex, CurrentPrintersettings.ThreeHolePunch, Header)
             Case modpagereturn.Good
             Case modpagereturn.CropBox
                 Message.postmessage("Error in Source Document Repairing. This may take a few Minutes.")
                 Message.pauseDiag()
+                Me.Read(filename)
                 filename = tfc.AddExtension("PDF", False)
                 PDF2PDF(filename)
                 Me.Clear()
@@ -105,9 +107,9 @@ Public Class PDF_Merge
                 modpages(CurrentPrintersettings.Duplex, CurrentPrintersettings.ThreeHolePunch, Header, False)
         End Select
         outDoc.Doc.Append(Me)
-        ' Called after every append, so form fields with the same name in different source
-        ' documents are not joined.
-        Form.MakeFieldsUnique()
+        ' Called on the merged document after every append, so form fields with the same name in
+        ' different source documents are not joined.
+        outDoc.Doc.Form.MakeFieldsUnique()
         ' With an odd page count, a blank page is added so the next document starts on a new
         ' sheet. For example, 3 pages become 4, and the next file begins on page 5.
         If CurrentPrintersettings.ForceNewPage = True Then
@@ -288,7 +290,8 @@ Public Class PDF_Merge
         Dim pageBitmap As Bitmap = Rendering.GetBitmap
         Dim t As Int64
         Dim r As Int64
-        If MediaBox.Width > MediaBox.Height Then
+        ' A quarter turn swaps the page's width and height, as it does the bitmap's.
+        If rotation = 90 Or rotation = 270 Then
 
             t = MediaBox.Width
             r = MediaBox.Height
@@ -314,6 +317,7 @@ Public Class PDF_Merge
         SetInfo(Page, "/Rotate", 0)
         Rect.String = MediaBox.String
         AddImageBitmap(pageBitmap, True)
+        pageBitmap.Dispose()
         DPI = 72
         Rendering.DotsPerInch = 72
 
@@ -371,6 +375,7 @@ Public Class PDF_Merge
 
         Next
         PDFDestdoc.Save(Filename)
+        PDFDestdoc.Clear()
 
     End Sub
     ''' <summary>

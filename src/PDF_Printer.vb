@@ -99,8 +99,9 @@ Public Class PDF_Printer
         End Select
     End Sub
     ''' <summary>
-    ''' The text is wrapped in pre so its line breaks and spacing are kept. It is chained onto new
-    ''' pages until all of it is placed, then each page is flattened before printing.
+    ''' The text is encoded and wrapped in pre so its characters, line breaks and spacing are kept.
+    ''' It is chained onto new pages until all of it is placed, then each page is flattened before
+    ''' printing.
     ''' </summary>
     Public Sub PrintString(Text As String)
 
@@ -110,7 +111,7 @@ Public Class PDF_Printer
 
         Rendering.DotsPerInch = DPI
 
-        Dim html As String = "<pre>" + Text + "</pre>"
+        Dim html As String = "<pre>" + Net.WebUtility.HtmlEncode(Text) + "</pre>"
         Dim theID As Integer = AddHtml(html)
         While Chainable(theID)
             Page = AddPage()
@@ -125,5 +126,6 @@ Public Class PDF_Printer
 
 
         Clear()
+        PrintFont.Dispose()
     End Sub
 End Class

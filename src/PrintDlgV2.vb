@@ -73,10 +73,10 @@ Public Class PrintDlgV2
         printdlg.PrinterSettings = Cursettings
 
         If (printdlg.ShowDialog() = Windows.Forms.DialogResult.OK) Then
-            ' The settings returned by the dialog replace the edited ones, so the form is refilled
-            ' from them.
+            ' The settings returned by the dialog replace the edited ones, so the printer list is
+            ' emptied and the form refilled from them.
             Cursettings = printdlg.PrinterSettings
-
+            Printlist.Items.Clear()
             Call Initfrm()
 
         End If

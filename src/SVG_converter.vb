@@ -80,9 +80,13 @@ Public Class SVG_converter
             End If
 
             imagedoc.Rendering.DotsPerInch = 300
-            Dim bm As New Bitmap(imagedoc.Rendering.GetBitmap)
+            Dim rendered As Bitmap = imagedoc.Rendering.GetBitmap
+            Dim bm As New Bitmap(rendered)
+            rendered.Dispose()
             bm.RotateFlip(RotateFlipType.Rotate90FlipNone)
             theID = AddImageBitmap(bm, True)
+            bm.Dispose()
+            imagedoc.Clear()
         Else
             HtmlOptions.BrowserWidth = TwipstoPixels(ImageW)
             theID = AddImageUrl("file://" & FileName)

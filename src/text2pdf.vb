@@ -32,8 +32,8 @@ Public Class Text2PDF
         Try
             Rect.Inset(inset_Side, Inset_Top)
             Rendering.DotsPerInch = DPI
-            ' The whole file is read into memory at once.
-            Dim html As String = "<pre>" + FiletoPrint.ReadToEnd + "</pre>"
+            ' The whole file is read into memory at once, and encoded so its characters are kept.
+            Dim html As String = "<pre>" + Net.WebUtility.HtmlEncode(FiletoPrint.ReadToEnd) + "</pre>"
             Dim theID As Integer = AddHtml(html)
             FiletoPrint.Close()
             While Chainable(theID)
@@ -46,12 +46,15 @@ Public Class Text2PDF
                 Flatten()
             Next
         Catch ex As PDFException
+            FiletoPrint.Close()
             ThrowException(ex, FIlename, "")
 
         Catch ex As Exception
+            FiletoPrint.Close()
             ThrowException(ex, FIlename, "")
 
         End Try
+        PrintFont.Dispose()
         success = True
 
 

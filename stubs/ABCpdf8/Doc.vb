@@ -443,12 +443,13 @@ Namespace WebSupergoo.ABCpdf8
         End Sub
 
         ''' <summary>
-        ''' Adds the other document's pages at the end.
+        ''' Adds the other document's pages at the end, with their form fields.
         ''' </summary>
         Public Sub Append(source As Doc)
             Dim other As PdfDocument = PdfReader.Open(New MemoryStream(source.Snapshot()), PdfDocumentOpenMode.Import)
             For Each p As PdfPage In other.Pages
                 cur = pdf.AddPage(p)
+                Form.AddFieldsOf(CurrentPage)
             Next
             ReadBoxes()
         End Sub

@@ -184,7 +184,9 @@ Namespace WebSupergoo.ABCpdf8
         Public Sub MakeFieldsUnique()
             If Not owner.pdf.Internals.Catalog.Elements.ContainsKey("/AcroForm") Then Return
             Dim seen As New HashSet(Of String)
-            For Each field As PdfSharp.Pdf.AcroForms.PdfAcroField In owner.pdf.AcroForm.Fields
+            Dim fields As PdfSharp.Pdf.AcroForms.PdfAcroField.PdfAcroFieldCollection = owner.pdf.AcroForm.Fields
+            For i As Integer = 0 To fields.Count - 1
+                Dim field As PdfSharp.Pdf.AcroForms.PdfAcroField = fields(i)
                 Dim name As String = field.Name
                 Dim n As Integer = 1
                 While seen.Contains(name)
@@ -193,6 +195,31 @@ Namespace WebSupergoo.ABCpdf8
                 End While
                 seen.Add(name)
                 If name <> field.Name Then field.Elements.SetString("/T", name)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Puts the fields of a page's widgets into the document's form, so that a page that Append
+        ''' brings in keeps its fields.
+        ''' </summary>
+        Friend Sub AddFieldsOf(page As PdfPage)
+            Dim annots As PdfArray = page.Elements.GetArray("/Annots")
+            If annots Is Nothing Then Return
+            Dim catalog As PdfDictionary = owner.pdf.Internals.Catalog
+            If Not catalog.Elements.ContainsKey("/AcroForm") Then
+                Dim form As New PdfDictionary(owner.pdf)
+                form.Elements("/Fields") = New PdfArray(owner.pdf)
+                owner.pdf.Internals.AddObject(form)
+                catalog.Elements("/AcroForm") = form.Reference
+            End If
+            Dim fields As PdfArray = catalog.Elements.GetDictionary("/AcroForm").Elements.GetArray("/Fields")
+            For Each item As PdfItem In annots.Elements
+                Dim field As PdfDictionary = TryCast(If(TypeOf item Is PdfReference, DirectCast(item, PdfReference).Value, item), PdfDictionary)
+                If field Is Nothing OrElse field.Elements.GetName("/Subtype") <> "/Widget" Then Continue For
+                While field.Elements.GetDictionary("/Parent") IsNot Nothing
+                    field = field.Elements.GetDictionary("/Parent")
+                End While
+                If Not fields.Elements.Contains(field.Reference) Then fields.Elements.Add(field.Reference)
             Next
         End Sub
     End Class

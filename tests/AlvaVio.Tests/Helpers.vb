@@ -111,6 +111,27 @@ Public Module Helpers
         Return file
     End Function
 
+    ''' <summary>
+    ''' A one-page PDF form with one text field, made with PDFsharp.
+    ''' </summary>
+    Public Function MakeForm(file As String, field As String, value As String) As String
+        Dim doc As New PdfSharp.Pdf.PdfDocument
+        Dim widget As New PdfSharp.Pdf.PdfDictionary(doc)
+        widget.Elements.SetName("/Type", "/Annot")
+        widget.Elements.SetName("/Subtype", "/Widget")
+        widget.Elements.SetName("/FT", "/Tx")
+        widget.Elements.SetString("/T", field)
+        widget.Elements.SetString("/V", value)
+        widget.Elements("/Rect") = New PdfSharp.Pdf.PdfRectangle(New PdfSharp.Drawing.XRect(100, 600, 200, 30))
+        doc.Internals.AddObject(widget)
+        doc.AddPage().Elements("/Annots") = New PdfSharp.Pdf.PdfArray(doc, widget.Reference)
+        Dim form As New PdfSharp.Pdf.PdfDictionary(doc)
+        form.Elements("/Fields") = New PdfSharp.Pdf.PdfArray(doc, widget.Reference)
+        doc.Internals.Catalog.Elements("/AcroForm") = form
+        doc.Save(file)
+        Return file
+    End Function
+
     Public ReadOnly Property PrinterOutput As String
         Get
             Return Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.UserProfile), "PDF")

@@ -60,9 +60,12 @@ Public Class JobTests
         merger.Createmergedoc()
         merger.Adddoc(MakePdf(Path.Combine(folder, "a.pdf"), 2), "Tab 1")
         merger.Adddoc(Write(folder, "b.txt", "bravo text"), "Tab 2")
+        merger.Adddoc(MakeForm(Path.Combine(folder, "form1.pdf"), "Name", "Ann"), "")
+        merger.Adddoc(MakeForm(Path.Combine(folder, "form2.pdf"), "Name", "Bob"), "")
         Dim output As String = Path.Combine(folder, "binder.pdf")
         merger.savemergedpdf(output)
-        Assert.Equal(3, Pages(output))
+        Assert.Equal(5, Pages(output))
+        Assert.Equal({"Name", "Name_2"}, PdfSharp.Pdf.IO.PdfReader.Open(output).AcroForm.Fields.Names)
         Assert.Equal("0 0 612 832", MediaBox(output, 1))
         Dim text As String = PdfText(output)
         Assert.True(text.IndexOf("Tab 1") < text.IndexOf("Page 2") AndAlso text.IndexOf("Page 2") < text.IndexOf("Tab 2"), text)
@@ -117,10 +120,18 @@ Public Class JobTests
     Public Sub Job9_ConfigInfTakesThePlaceOfTheCommandLine()
         Dim program As String = ProgramCopy()
         Write(program, "notes.txt", "from config")
-        Write(program, "Config.inf", "I:notes.txt" & vbCrLf & "O:config.pdf" & vbCrLf)
+        Write(program, "Config.inf", "I:notes.txt" & vbCrLf & vbCrLf & "O:config.pdf" & vbCrLf)
         Run(program, "I:notes.txt", "O:arguments.pdf")
         Assert.Contains("from config", PdfText(Path.Combine(program, "config.pdf")))
         Assert.False(File.Exists(Path.Combine(program, "arguments.pdf")))
+        ' A list in Config.inf without P or C converts each row to its own PDF.
+        Dim a As String = Write(program, "a.txt", "alpha")
+        Dim b As String = Write(program, "b.txt", "bravo")
+        WriteList(program, "<Path>" & a & "</Path><Header />", "<Path>" & b & "</Path><Header />")
+        Write(program, "Config.inf", "F:list.xml" & vbCrLf & "N:2" & vbCrLf)
+        Run(program)
+        Assert.Contains("alpha", PdfText(a & ".PDF"))
+        Assert.Contains("bravo", PdfText(b & ".PDF"))
     End Sub
 
     <Fact>

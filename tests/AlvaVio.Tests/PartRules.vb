@@ -43,21 +43,24 @@ Public Class PartRules
         Dim folder As String = NewFolder()
         UseSettings(Drawing.Printing.Duplex.Simplex, False, False)
         Dim turned As String = MakePdf(Path.Combine(folder, "turned.pdf"), 1)
-        Dim cropped As String = MakePdf(Path.Combine(folder, "cropped.pdf"), 1)
+        Dim cropped As String = MakePdf(Path.Combine(folder, "cropped.pdf"), 2)
         Dim d As New WebSupergoo.ABCpdf8.Doc
         d.Read(turned)
         d.SetInfo(d.Page, "/Rotate", 90)
         d.Save(turned)
         d.Read(cropped)
+        d.PageNumber = 2
         d.SetInfo(d.Page, "/CropBox:Rect", "0 392 306 792")
         d.Save(cropped)
         Dim binder As String = Merge(Tuple.Create(turned, "H"), Tuple.Create(MakePdf(Path.Combine(folder, "wide.pdf"), 1, 792, 612), "H"),
                                      Tuple.Create(cropped, "H"))
-        For page As Integer = 1 To 3
+        For page As Integer = 1 To 4
             Assert.Equal("0 0 612 832", MediaBox(binder, page))
             Assert.Equal(0, Rotation(binder, page))
         Next
-        Assert.Contains("Page 1", PdfText(binder).Split(ChrW(12))(2))
+        Assert.True(InkIn(binder, 0, 0.05, 0.2, 0.05, 1) > 0, "the turned page's text is not upright at the top left")
+        Dim repaired() As String = PdfText(binder).Split(ChrW(12))(2).Split({ChrW(10)}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal({"H", "Page 1"}, repaired.OrderBy(Function(line) line))
     End Sub
 
     <Fact>

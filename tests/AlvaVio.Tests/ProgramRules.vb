@@ -45,6 +45,8 @@ Public Class ProgramRules
         Write(Path.Combine(folder, "data"), "notes.txt", "climbed")
         Run(program, "I:..\data\notes.txt", "O:..\data\notes.pdf")
         Assert.Contains("climbed", PdfText(Path.Combine(folder, "data", "notes.pdf")))
+        Run(program, "I:..\data\notes.txt", "O:..\n")
+        Assert.Contains("climbed", PdfText(Path.Combine(folder, "n")))
     End Sub
 
     <Fact>
