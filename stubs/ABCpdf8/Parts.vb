@@ -206,19 +206,19 @@ Namespace WebSupergoo.ABCpdf8
             Dim annots As PdfArray = page.Elements.GetArray("/Annots")
             If annots Is Nothing Then Return
             Dim catalog As PdfDictionary = owner.pdf.Internals.Catalog
-            If Not catalog.Elements.ContainsKey("/AcroForm") Then
-                Dim form As New PdfDictionary(owner.pdf)
-                form.Elements("/Fields") = New PdfArray(owner.pdf)
-                owner.pdf.Internals.AddObject(form)
-                catalog.Elements("/AcroForm") = form.Reference
-            End If
-            Dim fields As PdfArray = catalog.Elements.GetDictionary("/AcroForm").Elements.GetArray("/Fields")
             For Each item As PdfItem In annots.Elements
                 Dim field As PdfDictionary = TryCast(If(TypeOf item Is PdfReference, DirectCast(item, PdfReference).Value, item), PdfDictionary)
                 If field Is Nothing OrElse field.Elements.GetName("/Subtype") <> "/Widget" Then Continue For
                 While field.Elements.GetDictionary("/Parent") IsNot Nothing
                     field = field.Elements.GetDictionary("/Parent")
                 End While
+                If Not catalog.Elements.ContainsKey("/AcroForm") Then
+                    Dim form As New PdfDictionary(owner.pdf)
+                    form.Elements("/Fields") = New PdfArray(owner.pdf)
+                    owner.pdf.Internals.AddObject(form)
+                    catalog.Elements("/AcroForm") = form.Reference
+                End If
+                Dim fields As PdfArray = catalog.Elements.GetDictionary("/AcroForm").Elements.GetArray("/Fields")
                 If Not fields.Elements.Contains(field.Reference) Then fields.Elements.Add(field.Reference)
             Next
         End Sub
