@@ -80,9 +80,7 @@ Public Class SVG_converter
             End If
 
             imagedoc.Rendering.DotsPerInch = 300
-            Dim rendered As Bitmap = imagedoc.Rendering.GetBitmap
-            Dim bm As New Bitmap(rendered)
-            rendered.Dispose()
+            Dim bm As Bitmap = imagedoc.Rendering.GetBitmap
             bm.RotateFlip(RotateFlipType.Rotate90FlipNone)
             theID = AddImageBitmap(bm, True)
             bm.Dispose()
