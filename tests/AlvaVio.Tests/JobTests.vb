@@ -1,9 +1,9 @@
 ''' <summary>
-''' One test for each job in shared/JOBS.md, started as a user starts it where it shows no dialog.
+''' One test for each of the program's jobs, started as a user starts it where it shows no dialog.
 ''' </summary>
 Public Class JobTests
     <Fact>
-    Public Sub Job1_ConvertsATextFileToPdf()
+    Public Sub ConvertsATextFileToPdf()
         Dim program As String = ProgramCopy()
         Write(program, "notes.txt", "Hello binder" & vbLf & "second line")
         Run(program, "I:notes.txt", "O:notes.pdf")
@@ -13,7 +13,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job2_ConvertsEachRowOfAListWithinTheCount()
+    Public Sub ConvertsEachRowOfAListWithinTheCount()
         Dim program As String = ProgramCopy()
         Dim a As String = Write(program, "a.txt", "alpha")
         Dim b As String = Write(program, "b.txt", "bravo")
@@ -29,7 +29,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job3_PrintsOneFileWithItsHeader()
+    Public Sub PrintsOneFileWithItsHeader()
         Dim program As String = ProgramCopy()
         Dim pdf As String = MakePdf(Path.Combine(program, "a.pdf"), 1)
         Dim before() As String = PrintedJobs()
@@ -41,7 +41,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job4_PrintsEachRowOfABinderList()
+    Public Sub PrintsEachRowOfABinderList()
         Dim program As String = ProgramCopy()
         Dim list As String = WriteList(program, "<Path>" & MakePdf(Path.Combine(program, "a.pdf"), 1) & "</Path><Header>A</Header>",
                                        "<Path>" & Write(program, "b.txt", "bravo") & "</Path><Header>B</Header>")
@@ -53,7 +53,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job5_MergesABinderWithHeadersIntoOnePdf()
+    Public Sub MergesABinderWithHeadersIntoOnePdf()
         Dim folder As String = NewFolder()
         UseSettings(Drawing.Printing.Duplex.Simplex, False, False)
         Dim merger As New PDF_Merge(False)
@@ -73,7 +73,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job6_SettingsDialogCarriesSimplexAndPunchToTheMerge()
+    Public Sub SettingsDialogCarriesSimplexAndPunchToTheMerge()
         Dim settings As UnifiedPrinterSettings = UseSettings(Drawing.Printing.Duplex.Vertical, False, False)
         settings.ToPage = 2
         Using dialog As New PrintDlgV2
@@ -95,7 +95,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job7_PlacesSvgDrawingsOnPages()
+    Public Sub PlacesSvgDrawingsOnPages()
         Dim program As String = ProgramCopy()
         Dim svg As String = Write(program, "box.svg", "<svg xmlns=""http://www.w3.org/2000/svg"" width=""200"" height=""200""><rect width=""200"" height=""200"" fill=""black""/></svg>")
         Dim output As String = Path.Combine(program, "drawing.pdf")
@@ -110,14 +110,14 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job8_ChecksAPdf()
+    Public Sub ChecksAPdf()
         Dim program As String = ProgramCopy()
         Assert.Contains("Scann good", Run(program, "T:" & MakePdf(Path.Combine(program, "a.pdf"), 2)))
         Assert.Contains("Error", Run(program, "T:" & Write(program, "bad.pdf", "not a pdf")))
     End Sub
 
     <Fact>
-    Public Sub Job9_ConfigInfTakesThePlaceOfTheCommandLine()
+    Public Sub ConfigInfTakesThePlaceOfTheCommandLine()
         Dim program As String = ProgramCopy()
         Write(program, "notes.txt", "from config")
         Write(program, "Config.inf", "I:notes.txt" & vbCrLf & vbCrLf & "O:config.pdf" & vbCrLf)
@@ -135,7 +135,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_LogsTheRunToAFile()
+    Public Sub LogsTheRunToAFile()
         Dim message As MessagePoster = MessagePoster.Instance
         Dim log As String = Path.Combine(NewFolder(), "run.log")
         Try
@@ -154,7 +154,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_DiagnosticsShowAndWaitAtTheEnd()
+    Public Sub DiagnosticsShowAndWaitAtTheEnd()
         Dim program As String = ProgramCopy()
         Write(program, "notes.txt", "notes")
         Dim output As String = Run(program, "W", "I:notes.txt", "O:notes.pdf")
