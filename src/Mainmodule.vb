@@ -39,7 +39,7 @@ Module Mainmodule
     Dim Message As MessagePoster = MessagePoster.Instance
     Dim Memory As MemoryManager = MemoryManager.Instance
     <STAThread()> Sub Main()
-        Dim S As String = System.DateTime.Now.ToString("HH:mm")
+        Dim StartTime As String = System.DateTime.Now.ToString("HH:mm")
         AllocConsole()
         Dim currentDomain As AppDomain = AppDomain.CurrentDomain
         AddHandler currentDomain.UnhandledException, AddressOf MyExceptionHandler
@@ -60,7 +60,7 @@ Module Mainmodule
             Message.pauseDiag()
         End If
         Message.postdiagmessage("Get Command line")
-        Dim MergeSuccessful As String = ""
+        Dim MergeFileName As String = ""
         ' Settings in Config.inf take priority. The command line is read only when the file is
         ' missing or sets no option, because ProcessINIFIle returns hassetting. Both are read
         ' before the converters below are built, since W sets the diagnosticsmode they take.
@@ -107,7 +107,7 @@ Module Mainmodule
         For i = 1 To CurrentPrintersettings.Copies
             If CurrentPrintersettings.PrinttoPDF Then
                 PDFMerger.Createmergedoc()
-                MergeSuccessful = GetFileName("PDF")
+                MergeFileName = GetFileName("PDF")
             End If
             If ListFile = "" Then
                 ProcessFile()
@@ -117,10 +117,10 @@ Module Mainmodule
             End If
             If CurrentPrintersettings.PrinttoPDF Then
                 Message.postmessage("Saving May Take a Few Minutes")
-                PDFMerger.savemergedpdf(MergeSuccessful)
+                PDFMerger.savemergedpdf(MergeFileName)
             End If
         Next
-        Message.postdiagmessage("Start: " & S)
+        Message.postdiagmessage("Start: " & StartTime)
         Message.postdiagmessage("End: " & System.DateTime.Now.ToString("HH:mm"))
         Message.waitdiagmsg("Press any Key to Exit")
         tfc.Delete()
@@ -272,13 +272,13 @@ End Sub
     End Sub
 
     Private Function Processcommandline() As Boolean
-        Dim process As Boolean = True
-        Dim Scaningfile As Boolean
+        Dim isprogrampath As Boolean = True
+        Dim hasinput As Boolean
         For Each line As String In Environment.GetCommandLineArgs()
             ' The first argument is the program path, so the flag skips it once. Every later
             ' argument is parsed as an option, and any argument at all marks the run as having
             ' input.
-            If process Then process = False Else Processcommandlinestring(line) : Scaningfile = True
+            If isprogrampath Then isprogrampath = False Else Processcommandlinestring(line) : hasinput = True
         Next
         ' With no arguments the run prints ListFile.LST from the program folder. If that file is
         ' missing this returns False, and Main then calls errorexit.
@@ -287,9 +287,9 @@ End Sub
             ListFile = AppDomain.CurrentDomain.BaseDirectory() & "ListFile.LST"
             CurrentPrintersettings.ToPage = CurrentPrintersettings.MaximumPage
             If File.Exists(ListFile) Then
-                Scaningfile = True
+                hasinput = True
             Else
-                Scaningfile = False
+                hasinput = False
             End If
         Else
             ' When neither mode was given, it is chosen from the paths. A list file, or an input
@@ -311,7 +311,7 @@ End Sub
         Else
             Message.postmessage("Converting To PDF")
         End If
-        Return Scaningfile
+        Return hasinput
     End Function
     Private Function ProcessINIFIle() As Boolean
         Dim FileName As String = GetPath("Config")
