@@ -48,7 +48,6 @@ Public Class PDF_Merge
     ''' placeholder. Whatever filename results is what gets read below.
     ''' </summary>
     Public Sub Adddoc(filename As String, Header As String)
-        FileType.GetFileType(filename)
         Select Case FileType.GetFileType(filename)
             Case File_Typer.DocType.HTML
                 filename = docconvert(filename)
@@ -182,7 +181,6 @@ Public Class PDF_Merge
         modpage = modpagereturn.Good
         Dim rotate As Int64 = Me.get_Rotation(PageNum)
 
-        Dim originalRotate As Int64 = rotate
         Me.PageNumber = PageNum
         ' The boxes are compared as strings, so any difference at all counts as a crop error.
         If RunTests Then
@@ -205,8 +203,6 @@ Public Class PDF_Merge
             Call Me.RotatePage(270)
             rotate = 90
         End If
-        Dim brect As XRect = Me.MediaBox
-        Dim crect As XRect = Me.CropBox
 
         If DiagMode Then
             Me.Rect.String = Me.MediaBox.String
@@ -270,7 +266,7 @@ Public Class PDF_Merge
 
                 Me.TextStyle.Bold = True
                 Me.FontSize = size
-                Dim thecirclecnt As Int64 = Me.AddText(header)
+                Me.AddText(header)
             End If
         End If
 
@@ -285,7 +281,7 @@ Public Class PDF_Merge
         Dim PageNumold As Int64 = PageNumber
         SetInfo(Page, "/Rotate", 0)
         DPI = 300
-        Rendering.DotsPerInch = 300
+        Rendering.DotsPerInch = DPI
         Rect.String = MediaBox.String
         Dim pageBitmap As Bitmap = Rendering.GetBitmap
         Dim t As Int64
@@ -319,7 +315,7 @@ Public Class PDF_Merge
         AddImageBitmap(pageBitmap, True)
         pageBitmap.Dispose()
         DPI = 72
-        Rendering.DotsPerInch = 72
+        Rendering.DotsPerInch = DPI
 
     End Sub
     ''' <summary>
@@ -357,15 +353,6 @@ Public Class PDF_Merge
                 PDFDestdoc.resizecurrentpage(True)
                 PDFDestdoc.AddImageDoc(Me, pagenum, MediaBox)
             Else
-                Dim theoffset As System.Text.StringBuilder = New System.Text.StringBuilder
-
-                theoffset.Append(CB.X.ToString)
-                theoffset.Append(" ")
-                theoffset.Append(CB.Y.ToString)
-                theoffset.Append(" ")
-                theoffset.Append(CB.Width.ToString)
-                theoffset.Append(" ")
-                theoffset.Append(CB.Height.ToString)
                 PDFDestdoc.resizecurrentpage(True)
                 PDFDestdoc.Rect.String = PDFDestdoc.MediaBox.String
                 Rect.String = CropBox.String
