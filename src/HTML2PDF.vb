@@ -15,8 +15,7 @@ Public Class HTML2PDF
     End Sub
     Protected Sub LoadHTML(ByVal FileName As String)
 
-        Dim usegraphic As String = False
-        Dim pcnt As Integer
+        Dim pagesid As Integer
 
 
         ' Landscape: drawing is rotated 90 degrees about the bottom-left corner and then shifted
@@ -35,8 +34,8 @@ Public Class HTML2PDF
             Rendering.DotsPerInch = DPI
             Rect.Width = W
             Rect.Height = H
-            pcnt = GetInfoInt(Root, "Pages")
-            SetInfo(pcnt, "/Rotate", "90")
+            pagesid = GetInfoInt(Root, "Pages")
+            SetInfo(pagesid, "/Rotate", "90")
         End If
 
 
@@ -44,7 +43,7 @@ Public Class HTML2PDF
         Rendering.DotsPerInch = DPI
         Try
             Current_HTMLEngine = DefaultHTMLEngine
-            AddImageURLLoop(pcnt, FileName)
+            AddImageURLLoop(pagesid, FileName)
             Current_HTMLEngine = DefaultHTMLEngine
         Catch ex As Exception
             ' The MSHtml fallback is tried only when Gecko is the default. Any other engine's
@@ -52,7 +51,7 @@ Public Class HTML2PDF
             If DefaultHTMLEngine = EngineType.Gecko Then
                 Try
                     Current_HTMLEngine = EngineType.MSHtml
-                    AddImageURLLoop(pcnt, FileName)
+                    AddImageURLLoop(pagesid, FileName)
                     Current_HTMLEngine = DefaultHTMLEngine
                 Catch ex1 As PDFException
                     ThrowException(ex1, FileName, "")
@@ -88,7 +87,6 @@ Public Class HTML2PDF
                 PageNumber = i
                 Flatten()
             Next
-            usegraphic = True
 
 
         Catch ex As PDFException

@@ -27,7 +27,7 @@ Public Class SVG_converter
     ''' 14.4 twips). For example, 850 is 8.5 inches, which is 12240 twips.
     ''' </summary>
     Public Sub ConvertSVG100(Filename As String, offsetl As Int64, offsett As Int64, svgwidth As Int64, svgheight As Int64, rotate As Boolean, PageWidth As Int64, PageHeight As Int64, pagenum As Int64, ImageW As Int64, ImageH As Int64)
-        ConvertSVG(Filename, ThousandtsInchtoTwip(offsetl), ThousandtsInchtoTwip(offsett), ThousandtsInchtoTwip(svgwidth), ThousandtsInchtoTwip(svgheight), rotate, ThousandtsInchtoTwip(PageWidth), ThousandtsInchtoTwip(PageHeight), pagenum, ThousandtsInchtoTwip(ImageW), ThousandtsInchtoTwip(ImageH))
+        ConvertSVG(Filename, HundredthsInchtoTwip(offsetl), HundredthsInchtoTwip(offsett), HundredthsInchtoTwip(svgwidth), HundredthsInchtoTwip(svgheight), rotate, HundredthsInchtoTwip(PageWidth), HundredthsInchtoTwip(PageHeight), pagenum, HundredthsInchtoTwip(ImageW), HundredthsInchtoTwip(ImageH))
     End Sub
     Private Sub ConvertSVG(Filename As String, offsetl As Int64, offsett As Int64, svgwidth As Int64, svgheight As Int64, rotate As Boolean, PageWidth As Int64, PageHeight As Int64, pagenum As Int64, ImageW As Int64, ImageH As Int64)
         Try
@@ -121,8 +121,8 @@ Public Class SVG_converter
         LoadSVGint(FileName, offsetl, offsett, svgwidth, svgheight, rotate, PageWidth, PageHeight, pagenum, ImageW, ImageH)
 
     End Sub
-    Private Function ThousandtsInchtoTwip(THouinches As Double) As Int64
-        Return InchestoTwips(THouinches / 100)
+    Private Function HundredthsInchtoTwip(hundredths As Double) As Int64
+        Return InchestoTwips(hundredths / 100)
     End Function
     Private Function InchestoTwips(inches As Double) As Int64
         Return inches * 1440
